@@ -131,7 +131,7 @@ Inherits XtraForm
             Dim psi As New ProcessStartInfo(url) With {.UseShellExecute = True}
             ' Process.Start can return Nothing when an existing browser takes the URL, and Using
             ' allows that. Disposing the Process object does not close the browser.
-            Using proc As Process = Process.Start(psi)
+            Using proc As Process = ShellLauncher.Start(psi)
                 ' fire-and-forget
             End Using
         Catch ex As Exception

@@ -7,7 +7,6 @@ Partial Public Class MainForm
 
     Private Const WeldaliaUrl As String = "https://vendor.example/"
     Private Const WeldaliaFreeSoftUrl As String = "https://vendor.example/freesoft/"
-    Private Const OnlineManualUrl As String = "https://vendor.example/help/doc-asset-extractor.html"
 
 #Region "Edit menu and tabs"
     Private Sub bbiSelectAllPlainText_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles bbiSelectAllPlainText.ItemClick
@@ -84,12 +83,12 @@ Partial Public Class MainForm
         OpenLatestVersionPage()
     End Sub
 
-    Private Sub bbiOpenSiriusSite_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles bbiOpenSiriusSite.ItemClick
-        OpenUrl(WeldaliaUrl)
+    Private Sub bbiOpenSiriusSite_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles bbiOpenDalrilinSite.ItemClick
+        OpenUrl(Dalrilin2Url)
     End Sub
 
-    Private Sub bbiSiriusCredit_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles bbiSiriusCredit.ItemClick
-        OpenUrl(WeldaliaUrl)
+    Private Sub bbiSiriusCredit_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles bbiDalrilinCredit.ItemClick
+        OpenUrl(Dalrilin2Url)
     End Sub
 
     Private Sub bbiAbout_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles bbiAbout.ItemClick
@@ -102,7 +101,7 @@ Partial Public Class MainForm
 
 #Region "Shell helpers"
     Private Sub OpenLatestVersionPage()
-        OpenUrl(WeldaliaFreeSoftUrl)
+        OpenUrl(Dalrilin2FreeSoftUrl)
     End Sub
 
     ''' <summary>
@@ -152,7 +151,7 @@ Partial Public Class MainForm
     ''' the handle and leaves the started process running.
     ''' </summary>
     Private Shared Sub StartShellProcess(startInfo As ProcessStartInfo)
-        Using proc = Process.Start(startInfo)
+        Using proc = Utils.ShellLauncher.Start(startInfo)
         End Using
     End Sub
 

@@ -45,13 +45,6 @@ Partial Public Class MainForm
     Private ReadOnly _coordinator As New DocumentBatchCoordinator(_imageProcessor, _textCleanup)
     Private ReadOnly _exportService As New HpAssetExportService(_imageProcessor)
 
-    Friend WithEvents colImgThumb As GridColumn
-    Friend WithEvents colImgSeq As GridColumn
-    Friend WithEvents colImgResolution As GridColumn
-    Friend WithEvents colImgFormat As GridColumn
-    Friend WithEvents colImgSize As GridColumn
-    Friend WithEvents lblImageMetaDetail As LabelControl
-
     Public Sub New()
         InitializeComponent()
         ApplyAppIcon()

@@ -228,7 +228,11 @@ Namespace Utils
                     Catch
                     End Try
                 End If
-                If form.DeviceDpi >= 96 Then Return form.DeviceDpi / 96.0
+                Try
+                    Dim deviceDpi As Integer = ReadDeviceDpi(form)
+                    If deviceDpi >= 96 Then Return deviceDpi / 96.0
+                Catch
+                End Try
                 Try
                     Using g As Graphics = form.CreateGraphics()
                         If g.DpiX >= 96.0F Then Return g.DpiX / 96.0
@@ -237,6 +241,15 @@ Namespace Utils
                 End Try
             End If
             Return 1.0
+        End Function
+
+        ''' <summary>
+        ''' Control.DeviceDpi is missing from Mono's System.Windows.Forms. Read in a method of its
+        ''' own, the MissingMethodException is raised at this call and caught by the caller.
+        ''' </summary>
+        <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+        Private Shared Function ReadDeviceDpi(form As Form) As Integer
+            Return form.DeviceDpi
         End Function
 
         Private Shared Function IsPointInAnyWorkingArea(pt As Point, screens As Screen()) As Boolean

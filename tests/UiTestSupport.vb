@@ -1,0 +1,123 @@
+Imports System.Reflection
+Imports System.Threading
+
+''' <summary>
+''' Runs the program's forms in tests as Program.Main does: on an STA thread with a Windows Forms
+''' message loop, with LOCALAPPDATA in a temporary folder and a recording xdg-open on PATH.
+''' </summary>
+Friend Module UiTestSupport
+
+    Friend ReadOnly SandboxDirectory As String = CreateSandbox()
+
+    ''' <summary>Every URL, file or folder that the program handed to xdg-open, one per line.</summary>
+    Friend ReadOnly OpenedLogPath As String = Path.Combine(SandboxDirectory, "xdg-open.log")
+
+    Private Function CreateSandbox() As String
+        Dim dir = Path.Combine(Path.GetTempPath(), "DocAssetExtractorTests_" & Guid.NewGuid().ToString("N"))
+        Dim binDir = Path.Combine(dir, "bin")
+        Directory.CreateDirectory(binDir)
+        Dim xdgOpen = Path.Combine(binDir, "xdg-open")
+        File.WriteAllText(xdgOpen, "#!/bin/sh" & vbLf & "echo ""$*"" >> """ & Path.Combine(dir, "xdg-open.log") & """" & vbLf)
+        Process.Start("chmod", "+x """ & xdgOpen & """").WaitForExit()
+        Dim stubsBin = Path.Combine(FindRepositoryRoot(), "stubs", "bin")
+        Environment.SetEnvironmentVariable("PATH", binDir & Path.PathSeparator & stubsBin & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+        Environment.SetEnvironmentVariable("LOCALAPPDATA", Path.Combine(dir, "localappdata"))
+        Return dir
+    End Function
+
+    Private Function FindRepositoryRoot() As String
+        Dim dir = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        While dir IsNot Nothing AndAlso Not Directory.Exists(Path.Combine(dir.FullName, "stubs", "bin"))
+            dir = dir.Parent
+        End While
+        Return dir.FullName
+    End Function
+
+    Friend Function ReadOpenedLog() As String
+        Return If(File.Exists(OpenedLogPath), File.ReadAllText(OpenedLogPath), String.Empty)
+    End Function
+
+    ''' <summary>Runs the body on a new STA thread, as the program's UI thread runs, and rethrows its failure.</summary>
+    Friend Sub RunOnUiThread(body As Action)
+        ' Reading the sandbox first sets PATH and LOCALAPPDATA before any form or process starts.
+        If Not Directory.Exists(SandboxDirectory) Then Throw New DirectoryNotFoundException(SandboxDirectory)
+        Dim failure As Exception = Nothing
+        Dim thread As New Thread(Sub()
+                                     Try
+                                         body()
+                                     Catch ex As Exception
+                                         failure = ex
+                                     End Try
+                                 End Sub)
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.Start()
+        thread.Join()
+        If failure IsNot Nothing Then
+            Throw New Exception(failure.Message, failure)
+        End If
+    End Sub
+
+    ''' <summary>Creates and shows the main form, runs the body with it, and closes it.</summary>
+    Friend Sub WithMainForm(body As Action(Of MainForm))
+        RunOnUiThread(Sub()
+                          Using form As New MainForm()
+                              form.Show()
+                              Pump(Function() form.Visible)
+                              body(form)
+                              form.Close()
+                          End Using
+                      End Sub)
+    End Sub
+
+    ''' <summary>Processes window messages until the condition holds; fails after the time-out.</summary>
+    Friend Sub Pump(condition As Func(Of Boolean), Optional timeoutMs As Integer = 20000)
+        Dim watch = Stopwatch.StartNew()
+        Do
+            Application.DoEvents()
+            If condition() Then Return
+            If watch.ElapsedMilliseconds > timeoutMs Then Throw New TimeoutException("The UI did not reach the expected state.")
+            Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Answers the modal dialogs that the program opens next, in order, as a user would: each handler
+    ''' gets the dialog form and closes it. Returns the captions of the dialogs answered.
+    ''' </summary>
+    Friend Function AnswerDialogs(owner As Form, ParamArray handlers As Action(Of Form)()) As List(Of String)
+        Dim captions As New List(Of String)
+        Dim pending As New Queue(Of Action(Of Form))(handlers)
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 50}
+        Dim busy = False
+        AddHandler timer.Tick, Sub()
+                                   If busy OrElse pending.Count = 0 Then Return
+                                   Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f IsNot owner AndAlso f.Visible AndAlso f.Modal)
+                                   If dialog Is Nothing Then Return
+                                   busy = True
+                                   captions.Add(dialog.Text)
+                                   pending.Dequeue()(dialog)
+                                   busy = False
+                                   If pending.Count = 0 Then timer.Stop()
+                               End Sub
+        timer.Start()
+        Return captions
+    End Function
+
+    ''' <summary>A dialog handler that closes the dialog with the given result.</summary>
+    Friend Function Answer(result As DialogResult) As Action(Of Form)
+        Return Sub(dialog) dialog.DialogResult = result
+    End Function
+
+    Friend Function GetMember(Of T)(target As Object, name As String) As T
+        Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
+        Dim prop = target.GetType().GetProperty(name, flags)
+        If prop IsNot Nothing Then Return DirectCast(prop.GetValue(target), T)
+        Return DirectCast(target.GetType().GetField(name, flags).GetValue(target), T)
+    End Function
+
+    Friend Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
+        Dim method = target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic)
+        Return method.Invoke(target, args)
+    End Function
+
+End Module
