@@ -26,7 +26,7 @@ Friend Module UiTestSupport
     End Function
 
     Private Function FindRepositoryRoot() As String
-        Dim dir = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
+        Dim dir = New DirectoryInfo(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location))
         While dir IsNot Nothing AndAlso Not Directory.Exists(Path.Combine(dir.FullName, "stubs", "bin"))
             dir = dir.Parent
         End While
@@ -37,25 +37,45 @@ Friend Module UiTestSupport
         Return If(File.Exists(OpenedLogPath), File.ReadAllText(OpenedLogPath), String.Empty)
     End Function
 
-    ''' <summary>Runs the body on a new STA thread, as the program's UI thread runs, and rethrows its failure.</summary>
+    ''' <summary>
+    ''' Runs the body on the tests' one UI thread, an STA thread as the program's own, and rethrows
+    ''' its failure. One thread serves every test because Windows Forms delivers the awaited
+    ''' continuations of every form to the thread on which its synchronization context began.
+    ''' </summary>
     Friend Sub RunOnUiThread(body As Action)
-        ' Reading the sandbox first sets PATH and LOCALAPPDATA before any form or process starts.
-        If Not Directory.Exists(SandboxDirectory) Then Throw New DirectoryNotFoundException(SandboxDirectory)
         Dim failure As Exception = Nothing
-        Dim thread As New Thread(Sub()
-                                     Try
-                                         body()
-                                     Catch ex As Exception
-                                         failure = ex
-                                     End Try
-                                 End Sub)
-        thread.SetApartmentState(ApartmentState.STA)
-        thread.Start()
-        thread.Join()
+        Using done As New ManualResetEventSlim()
+            UiWork.Add(Sub()
+                           Try
+                               body()
+                           Catch ex As Exception
+                               failure = ex
+                           Finally
+                               done.Set()
+                           End Try
+                       End Sub)
+            done.Wait()
+        End Using
         If failure IsNot Nothing Then
             Throw New Exception(failure.Message, failure)
         End If
     End Sub
+
+    Private ReadOnly UiWork As Concurrent.BlockingCollection(Of Action) = StartUiThread()
+
+    Private Function StartUiThread() As Concurrent.BlockingCollection(Of Action)
+        ' Reading the sandbox first sets PATH and LOCALAPPDATA before any form or process starts.
+        If Not Directory.Exists(SandboxDirectory) Then Throw New DirectoryNotFoundException(SandboxDirectory)
+        Dim work As New Concurrent.BlockingCollection(Of Action)()
+        Dim thread As New Thread(Sub()
+                                     For Each item In work.GetConsumingEnumerable()
+                                         item()
+                                     Next
+                                 End Sub) With {.IsBackground = True}
+        thread.SetApartmentState(ApartmentState.STA)
+        thread.Start()
+        Return work
+    End Function
 
     ''' <summary>Creates and shows the main form, runs the body with it, and closes it.</summary>
     Friend Sub WithMainForm(body As Action(Of MainForm))
@@ -107,6 +127,37 @@ Friend Module UiTestSupport
     Friend Function Answer(result As DialogResult) As Action(Of Form)
         Return Sub(dialog) dialog.DialogResult = result
     End Function
+
+    ''' <summary>
+    ''' Writes a Word, a PowerPoint and a PDF file, each with text and one image, into the folder
+    ''' and returns their paths in that order.
+    ''' </summary>
+    Friend Function WriteSampleDocuments(folder As String) As String()
+        Dim docx = Path.Combine(folder, "report.docx")
+        TestInputs.WriteDocx(docx, TestInputs.WordPara("Word heading", "<w:outlineLvl w:val=""0""/>") &
+                             TestInputs.WordPara("Word body text.") & TestInputs.WordPicture("image1"),
+                             media:=New Dictionary(Of String, Byte()) From {{"image1.png", TestInputs.MakePng(200, 150, Color.SeaGreen)}})
+        Dim pptx = Path.Combine(folder, "slides.pptx")
+        TestInputs.WritePptx(pptx, {New KeyValuePair(Of Integer, String)(1, TestInputs.SlideShape("title", "Slide title") &
+                                                                            TestInputs.SlideShape("body", "Slide point") &
+                                                                            TestInputs.SlidePicture("image2"))},
+                             New Dictionary(Of String, Byte()) From {{"image2.jpg", TestInputs.MakeJpeg(160, 120, Color.Goldenrod)}})
+        Dim pdf = Path.Combine(folder, "paper.pdf")
+        Dim builder As New UglyToad.PdfPig.Writer.PdfDocumentBuilder()
+        Dim font = builder.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+        Dim page = builder.AddPage(UglyToad.PdfPig.Content.PageSize.A4)
+        page.AddText("PDF body line.", 11, New UglyToad.PdfPig.Core.PdfPoint(50, 700), font)
+        page.AddJpeg(TestInputs.MakeJpeg(120, 100, Color.SteelBlue), New UglyToad.PdfPig.Core.PdfRectangle(50, 100, 170, 200))
+        File.WriteAllBytes(pdf, builder.Build())
+        Return {docx, pptx, pdf}
+    End Function
+
+    ''' <summary>Queues the files as a drop or the file dialog does, runs 抽出を実行 and waits for the run to end.</summary>
+    Friend Sub QueueAndExtract(form As MainForm, paths As String())
+        CallPrivate(form, "AddSourcePaths", New Object() {paths})
+        GetMember(Of DevExpress.XtraBars.BarButtonItem)(form, "bbiExtract").PerformClick()
+        Pump(Function() Not GetMember(Of Boolean)(form, "_isBusy"))
+    End Sub
 
     Friend Function GetMember(Of T)(target As Object, name As String) As T
         Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
