@@ -5,6 +5,7 @@ Imports DevExpress.XtraBars
 Imports DevExpress.XtraEditors
 Imports DevExpress.XtraGrid
 Imports DevExpress.XtraGrid.Views.Grid
+Imports DevExpress.XtraTab
 Imports DocAssetExtractor.Models
 Imports DocAssetExtractor.Utils
 Imports UiTestSupport
@@ -148,6 +149,165 @@ Public Class MainFormJobTests
                          Assert.Contains("<h2>Word heading</h2>", GetMember(Of MemoEdit)(form, "txtCleanHtml").Text)
                          Assert.Equal(BarItemVisibility.Never, Item(form, "beiProgress").Visibility)
                          Assert.StartsWith("抽出完了：4/4 ファイル成功・有効画像 3枚（小除外 1 / 重複除外 1）", Footer(form))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J6_Cancel_StopsTheRunAndMarksUnfinishedRowsCancelled()
+        Dim paths = WriteSampleDocuments(_tmp.Path)
+        WithMainForm(Sub(form)
+                         CallPrivate(form, "AddSourcePaths", New Object() {paths})
+                         Item(form, "bbiExtract").PerformClick()
+                         Assert.True(Item(form, "bbiCancel").Enabled)
+                         Item(form, "bbiCancel").PerformClick()
+                         Pump(Function() Not GetMember(Of Boolean)(form, "_isBusy"))
+
+                         Assert.All(Queue(form), Sub(q) Assert.Equal("キャンセル", q.StatusText))
+                         Assert.Null(GetMember(Of ExtractedBundle)(form, "_currentBundle"))
+                         Assert.False(Item(form, "bbiCancel").Enabled)
+                         Assert.Equal("抽出処理をキャンセルしました。", Footer(form))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J7_ChooseShownDocument_CombinedOneFileOrTheErrorText()
+        Dim paths = WriteSampleDocuments(_tmp.Path)
+        Dim broken = _tmp.Combine("broken.pdf")
+        File.WriteAllText(broken, "not a pdf")
+        WithMainForm(Sub(form)
+                         QueueAndExtract(form, paths.Concat({broken}).ToArray())
+                         Dim combo = GetMember(Of ComboBoxEdit)(form, "cboTargetDocument")
+                         Dim text = GetMember(Of MemoEdit)(form, "txtPlainText")
+                         Assert.Equal({"（全ファイル統合）", "report.docx（画像1枚）", "slides.pptx（画像1枚）", "paper.pdf（画像1枚）", "broken.pdf [エラー]"},
+                                      combo.Properties.Items.Cast(Of Object)().ToArray())
+                         Assert.Contains("Slide point", text.Text)
+                         Assert.Equal("エラー", Queue(form)(3).StatusText)
+
+                         combo.SelectedIndex = 1
+                         Assert.Contains("Word body text.", text.Text)
+                         Assert.DoesNotContain("Slide point", text.Text)
+                         Assert.DoesNotContain("Slide point", GetMember(Of MemoEdit)(form, "txtCleanHtml").Text)
+
+                         combo.SelectedIndex = 4
+                         Assert.StartsWith("【抽出エラー】" & Environment.NewLine & "PDF ファイルとして読み取れませんでした。", text.Text)
+                         Assert.EndsWith("詳しい原因は「表示」→「抽出ログを表示...」で確認できます。", text.Text)
+                         Assert.Equal(String.Empty, GetMember(Of MemoEdit)(form, "txtCleanHtml").Text)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J8_ViewOutputs_TabsFromTheViewMenuAndImagePreviewWithPlannedSize()
+        Dim paths = WriteSampleDocuments(_tmp.Path)
+        WithMainForm(Sub(form)
+                         QueueAndExtract(form, paths)
+                         Dim tabs = GetMember(Of XtraTabControl)(form, "tabPreview")
+                         For Each pair In {("bbiTabCleanHtml", "tpCleanHtml"), ("bbiTabHtmlPreview", "tpHtmlPreview"), ("bbiTabImagePreview", "tpImagePreview"), ("bbiTabPlainText", "tpPlainText")}
+                             Item(form, pair.Item1).PerformClick()
+                             Assert.Same(GetMember(Of XtraTabPage)(form, pair.Item2), tabs.SelectedTabPage)
+                         Next
+
+                         ' The planned export size follows the options: 160×120 fits under 100 px as 100×75.
+                         GetMember(Of ExtractOptions)(form, "_options").MaxExportWidthPx = 100
+                         GetMember(Of GridView)(form, "gvImages").FocusedRowHandle = 1
+                         Assert.Equal("No.002  image2.jpg  （slides.pptx / スライド1）", GetMember(Of LabelControl)(form, "lblImageMetaTitle").Text)
+                         Assert.StartsWith("元サイズ: 160×120 (JPG, ", GetMember(Of LabelControl)(form, "lblImageMetaDetail").Text)
+                         Assert.EndsWith("→  書き出し予定: 100×75 (JPG)", GetMember(Of LabelControl)(form, "lblImageMetaDetail").Text)
+                         Assert.Equal(New Size(160, 120), GetMember(Of PictureEdit)(form, "picPreview").Image.Size)
+
+                         CallPrivate(form, "gvImages_DoubleClick", form, EventArgs.Empty)
+                         Assert.Same(GetMember(Of XtraTabPage)(form, "tpImagePreview"), tabs.SelectedTabPage)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J9_ChooseImages_MenusChangeSelectionAndSummaryCount()
+        Dim paths = WriteSampleDocuments(_tmp.Path)
+        WithMainForm(Sub(form)
+                         QueueAndExtract(form, paths)
+                         Dim images = GetMember(Of BindingList(Of ExtractedImageItem))(form, "_imageBindingList")
+                         Dim summary = GetMember(Of LabelControl)(form, "lblSummaryStats")
+                         Dim selected = Function() String.Concat(images.Select(Function(i) If(i.IsSelected, "1", "0")))
+
+                         Item(form, "bbiUnselectAllImages").PerformClick()
+                         Assert.Equal("000", selected())
+                         Assert.Contains("出力画像: 0/3枚", summary.Text)
+
+                         GetMember(Of GridView)(form, "gvImages").FocusedRowHandle = 0
+                         Item(form, "bbiImgToggleSelect").PerformClick()
+                         Assert.Equal("100", selected())
+                         Assert.Contains("出力画像: 1/3枚", summary.Text)
+                         Item(form, "bbiImgInvertSelection").PerformClick()
+                         Assert.Equal("011", selected())
+                         Assert.Equal("抽出画像の出力選択状態を反転しました。", Footer(form))
+                         Item(form, "bbiSelectAllImages").PerformClick()
+                         Assert.Equal("111", selected())
+                         Assert.Contains("出力画像: 3/3枚", summary.Text)
+                     End Sub)
+    End Sub
+
+    Private Shared Sub ClickDialogButton(dialog As Form, text As String)
+        dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = text).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub J10_SaveOneImage_WritesTheFileChosenInTheSaveDialogWithTheSettings()
+        Dim paths = WriteSampleDocuments(_tmp.Path)
+        Dim target = _tmp.Combine("saved.png")
+        WithMainForm(Sub(form)
+                         QueueAndExtract(form, paths)
+                         GetMember(Of ExtractOptions)(form, "_options").MaxExportWidthPx = 100
+                         GetMember(Of GridView)(form, "gvImages").FocusedRowHandle = 0
+                         Dim suggested = String.Empty
+                         AnswerDialogs(form, Sub(dialog)
+                                                 Dim nameBox = dialog.Controls.OfType(Of ComboBox)().Single(Function(c) c.Text.StartsWith("img_"))
+                                                 suggested = nameBox.Text
+                                                 nameBox.Text = target
+                                                 ClickDialogButton(dialog, "Save")
+                                             End Sub)
+                         Item(form, "bbiSaveSelectedImage").PerformClick()
+
+                         Assert.Equal("img_001.png", suggested)
+                         Assert.Equal((New Size(100, 75), "png"), TestInputs.Describe(File.ReadAllBytes(target)))
+                         Assert.Equal("画像を保存しました: saved.png (100×75)", Footer(form))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub J11_J12_ExportWebAssets_ThenIntoANewSubfolderAndOpenTheLastFolder()
+        Dim paths = WriteSampleDocuments(_tmp.Path)
+        WithMainForm(Sub(form)
+                         QueueAndExtract(form, paths)
+                         Dim images = GetMember(Of BindingList(Of ExtractedImageItem))(form, "_imageBindingList")
+                         images(1).IsSelected = False
+                         Dim lastFolder = Item(form, "bbiOpenLastExportDir")
+                         Assert.False(lastFolder.Enabled)
+
+                         ' The folder dialog opens at the first file's folder; the completion dialog is answered No.
+                         Dim captions = AnswerDialogs(form, Sub(d) ClickDialogButton(d, "OK"), Answer(DialogResult.No))
+                         Item(form, "bbiExportHpAssets").PerformClick()
+                         Pump(Function() Not GetMember(Of Boolean)(form, "_isBusy") AndAlso captions.Count = 2)
+                         Assert.Equal({"img_001.png", "img_002.jpg"}, Directory.GetFiles(_tmp.Combine("images")).Select(AddressOf Path.GetFileName).OrderBy(Function(n) n).ToArray())
+                         Assert.Contains("Slide point", File.ReadAllText(_tmp.Combine("text.txt")))
+                         Assert.Contains("<h2>Word heading</h2>", File.ReadAllText(_tmp.Combine("content.html")))
+                         Assert.Equal("書き出し完了", captions(1))
+
+                         ' Outputs exist now: after confirmation the export goes to a new subfolder, which is then opened.
+                         captions = AnswerDialogs(form, Sub(d) ClickDialogButton(d, "OK"), Answer(DialogResult.OK), Answer(DialogResult.Yes))
+                         Item(form, "bbiExportHpAssets").PerformClick()
+                         Pump(Function() Not GetMember(Of Boolean)(form, "_isBusy") AndAlso captions.Count = 3)
+                         Dim subfolder = Directory.GetDirectories(_tmp.Path, "HP素材_*").Single()
+                         Assert.Equal("書き出し先の確認", captions(1))
+                         Assert.Equal(2, Directory.GetFiles(Path.Combine(subfolder, "images")).Length)
+                         Pump(Function() ReadOpenedLog().Contains(subfolder))
+
+                         ' J12: the last export folder opens while it exists.
+                         Assert.True(lastFolder.Enabled)
+                         File.Delete(OpenedLogPath)
+                         lastFolder.PerformClick()
+                         Pump(Function() ReadOpenedLog().Contains(subfolder))
+                         Directory.Delete(subfolder, True)
+                         CallPrivate(form, "UpdateControlStates")
+                         Assert.False(lastFolder.Enabled)
                      End Sub)
     End Sub
 
