@@ -1,5 +1,3 @@
-Imports System.Drawing.Imaging
-Imports System.IO
 Imports System.Threading
 Imports DocAssetExtractor.Models
 Imports DocAssetExtractor.Services
@@ -7,20 +5,15 @@ Imports UglyToad.PdfPig.Content
 Imports UglyToad.PdfPig.Core
 Imports UglyToad.PdfPig.Fonts.Standard14Fonts
 Imports UglyToad.PdfPig.Writer
-Imports Xunit
 
 ' PDFs are built in each test with PdfPig's own PdfDocumentBuilder and written to a temp folder.
 Public Class PdfExtractServiceTests
     Implements IDisposable
 
-    Private ReadOnly _dir As String = Path.Combine(Path.GetTempPath(), "PdfExtractTests_" & Guid.NewGuid().ToString("N"))
-
-    Public Sub New()
-        Directory.CreateDirectory(_dir)
-    End Sub
+    Private ReadOnly _tmp As New TestInputs.TempFolder()
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Directory.Delete(_dir, True)
+        _tmp.Dispose()
     End Sub
 
     ' Each page is a list of (text, font size, baseline y); the image, if any, goes on every page.
@@ -37,22 +30,9 @@ Public Class PdfExtractServiceTests
                 If asPng Then page.AddPng(image, area) Else page.AddJpeg(image, area)
             End If
         Next
-        Dim filePath = Path.Combine(_dir, name)
+        Dim filePath = _tmp.Combine(name)
         File.WriteAllBytes(filePath, builder.Build())
         Return filePath
-    End Function
-
-    Private Shared Function MakeImage(format As ImageFormat) As Byte()
-        Using bmp As New Bitmap(120, 100)
-            Using g = Graphics.FromImage(bmp)
-                g.Clear(Color.SteelBlue)
-                g.FillEllipse(Brushes.Orange, 10, 10, 60, 50)
-            End Using
-            Using ms As New MemoryStream()
-                bmp.Save(ms, format)
-                Return ms.ToArray()
-            End Using
-        End Using
     End Function
 
     Private Function Extract(filePath As String, ct As CancellationToken, ByRef duplicate As Integer) As ExtractedDocumentResult
@@ -65,7 +45,7 @@ Public Class PdfExtractServiceTests
     Public Sub J5_ExtractPdf_TextHeadingAndJpegReachBundle()
         Dim filePath = WritePdf("j5.pdf", {New(String, Double, Double)() {
             ("Quarterly Report", 20, 760), ("Sales grew in every region", 12, 720), ("during the third quarter", 12, 706)}},
-            MakeImage(ImageFormat.Jpeg))
+            TestInputs.MakeJpeg(120, 100))
 
         Using bundle = New DocumentBatchCoordinator(New ImageProcessorService(), New TextCleanupService()).
             ExtractBatchAsync({filePath}, New ExtractOptions(), Nothing, CancellationToken.None).Result
@@ -101,7 +81,7 @@ Public Class PdfExtractServiceTests
     <Fact>
     Public Sub PdfImages_AcceptedOnPage1_SameImageOnPage2CountedAsDuplicate()
         Dim page = New(String, Double, Double)() {("Picture", 12, 760)}
-        Dim filePath = WritePdf("dup.pdf", {page, page}, MakeImage(ImageFormat.Png), asPng:=True)
+        Dim filePath = WritePdf("dup.pdf", {page, page}, TestInputs.MakePng(120, 100), asPng:=True)
         Dim duplicate = 0
 
         Dim result = Extract(filePath, CancellationToken.None, duplicate)
@@ -115,7 +95,7 @@ Public Class PdfExtractServiceTests
 
     <Fact>
     Public Sub PdfDamagedFile_NonPdfRenamedToPdfGivesErrorResult()
-        Dim filePath = Path.Combine(_dir, "fake.pdf")
+        Dim filePath = _tmp.Combine("fake.pdf")
         File.WriteAllText(filePath, "This is a plain text file, not a PDF.")
 
         Dim result = Extract(filePath, CancellationToken.None, 0)

@@ -39,8 +39,9 @@ Friend Module UiTestSupport
 
     ''' <summary>
     ''' Runs the body on the tests' one UI thread, an STA thread as the program's own, and rethrows
-    ''' its failure. One thread serves every test because Windows Forms delivers the awaited
-    ''' continuations of every form to the thread on which its synchronization context began.
+    ''' its failure. One thread serves every test because Mono's Windows Forms delivers the awaited
+    ''' continuations of every form to the thread that made the first control, so every test that
+    ''' makes a control makes it here.
     ''' </summary>
     Friend Sub RunOnUiThread(body As Action)
         Dim failure As Exception = Nothing

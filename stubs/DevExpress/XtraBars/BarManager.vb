@@ -73,7 +73,7 @@ Namespace DevExpress.XtraBars
                 If owner IsNot Nothing Then owner.MainMenuStrip = menu
                 strip = menu
             ElseIf bar Is StatusBar Then
-                Dim status As New StatusStrip() With {.SizingGrip = bar.OptionsBar.DrawSizeGrip}
+                Dim status As New StatusBarStrip() With {.SizingGrip = bar.OptionsBar.DrawSizeGrip}
                 AddHandler status.Layout, Sub() FitSpringLabels(status)
                 strip = status
             Else
@@ -114,6 +114,39 @@ Namespace DevExpress.XtraBars
             item?.PerformClick()
             Return item IsNot Nothing
         End Function
+    End Class
+
+    ''' <summary>
+    ''' A status strip that keeps a cursor set on it, as DevExpress' status bar does. Mono's StatusStrip
+    ''' sets its cursor to Default on each mouse move off its sizing grip, before the move reaches the
+    ''' items; that reset is skipped unless it ends the grip's own cursor.
+    ''' </summary>
+    Friend Class StatusBarStrip
+        Inherits StatusStrip
+
+        Private Const WM_MOUSEMOVE As Integer = &H200
+        Private Const AnyMouseButton As Integer = &H73
+        Private _gripReset As Boolean
+
+        Public Overrides Property Cursor As Cursor
+            Get
+                Return MyBase.Cursor
+            End Get
+            Set(value As Cursor)
+                Dim skip = _gripReset AndAlso value Is Cursors.Default AndAlso MyBase.Cursor IsNot Cursors.SizeNWSE
+                _gripReset = False
+                If Not skip Then MyBase.Cursor = value
+            End Set
+        End Property
+
+        Protected Overrides Sub WndProc(ByRef m As Message)
+            _gripReset = m.Msg = WM_MOUSEMOVE AndAlso (m.WParam.ToInt64() And AnyMouseButton) = 0
+            Try
+                MyBase.WndProc(m)
+            Finally
+                _gripReset = False
+            End Try
+        End Sub
     End Class
 
     ''' <summary>A panel that holds the strips of the bars docked in it and is as tall as they are.</summary>
