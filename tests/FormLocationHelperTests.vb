@@ -1,5 +1,4 @@
 Imports DocAssetExtractor.Utils
-Imports UiTestSupport
 
 Public Class FormLocationHelperTests
     Implements IDisposable

@@ -8,7 +8,6 @@ Imports DevExpress.XtraGrid.Views.Grid
 Imports DevExpress.XtraTab
 Imports DocAssetExtractor.Models
 Imports DocAssetExtractor.Utils
-Imports UiTestSupport
 
 ''' <summary>
 ''' One test per job of shared/JOBS.md, through the main form as Program.Main joins it, under the
