@@ -20,14 +20,6 @@ Public Class MainFormDialogJobTests
         _tmp.Dispose()
     End Sub
 
-    Private Shared Function Item(form As MainForm, name As String) As BarItem
-        Return GetMember(Of BarItem)(form, name)
-    End Function
-
-    Private Shared Function Footer(form As MainForm) As String
-        Return Item(form, "bsiStatus").Caption
-    End Function
-
     ''' <summary>Runs the click and returns the lines xdg-open got from it, once it got the expected one.</summary>
     Private Shared Function OpenedBy(expected As String, click As Action) As String()
         Dim before = ReadOpenedLog().Length

@@ -22,16 +22,8 @@ Public Class MainFormJobTests
         _tmp.Dispose()
     End Sub
 
-    Private Shared Function Item(form As MainForm, name As String) As BarItem
-        Return GetMember(Of BarItem)(form, name)
-    End Function
-
     Private Shared Function Queue(form As MainForm) As IList(Of SourceQueueItem)
         Return GetMember(Of IList(Of SourceQueueItem))(form, "_sourceQueue")
-    End Function
-
-    Private Shared Function Footer(form As MainForm) As String
-        Return Item(form, "bsiStatus").Caption
     End Function
 
     <Fact>

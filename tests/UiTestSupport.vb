@@ -69,8 +69,8 @@ Friend Module UiTestSupport
         If Not Directory.Exists(SandboxDirectory) Then Throw New DirectoryNotFoundException(SandboxDirectory)
         Dim work As New Concurrent.BlockingCollection(Of Action)()
         Dim thread As New Thread(Sub()
-                                     For Each item In work.GetConsumingEnumerable()
-                                         item()
+                                     For Each queued In work.GetConsumingEnumerable()
+                                         queued()
                                      Next
                                  End Sub) With {.IsBackground = True}
         thread.SetApartmentState(ApartmentState.STA)
@@ -156,9 +156,19 @@ Friend Module UiTestSupport
     ''' <summary>Queues the files as a drop or the file dialog does, runs 抽出を実行 and waits for the run to end.</summary>
     Friend Sub QueueAndExtract(form As MainForm, paths As String())
         CallPrivate(form, "AddSourcePaths", New Object() {paths})
-        GetMember(Of DevExpress.XtraBars.BarButtonItem)(form, "bbiExtract").PerformClick()
+        Item(form, "bbiExtract").PerformClick()
         Pump(Function() Not GetMember(Of Boolean)(form, "_isBusy"))
     End Sub
+
+    ''' <summary>The main form's bar item of that name.</summary>
+    Friend Function Item(form As MainForm, name As String) As DevExpress.XtraBars.BarItem
+        Return GetMember(Of DevExpress.XtraBars.BarItem)(form, name)
+    End Function
+
+    ''' <summary>The status-bar message that the program shows last.</summary>
+    Friend Function Footer(form As MainForm) As String
+        Return Item(form, "bsiStatus").Caption
+    End Function
 
     Friend Function GetMember(Of T)(target As Object, name As String) As T
         Dim flags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
