@@ -145,7 +145,15 @@ Public Class MainFormJobTests
 
     <Fact>
     Public Sub J6_Cancel_StopsTheRunAndMarksUnfinishedRowsCancelled()
-        Dim paths = WriteSampleDocuments(_tmp.Path)
+        ' A first document of a few hundred pages keeps the run going past the click on キャンセル.
+        Dim builder As New UglyToad.PdfPig.Writer.PdfDocumentBuilder()
+        Dim font = builder.AddStandard14Font(UglyToad.PdfPig.Fonts.Standard14Fonts.Standard14Font.Helvetica)
+        For pageNo = 1 To 300
+            builder.AddPage(UglyToad.PdfPig.Content.PageSize.A4).AddText($"Page {pageNo} of a long document.", 11, New UglyToad.PdfPig.Core.PdfPoint(50, 700), font)
+        Next
+        Dim longPdf = _tmp.Combine("long.pdf")
+        File.WriteAllBytes(longPdf, builder.Build())
+        Dim paths = {longPdf}.Concat(WriteSampleDocuments(_tmp.Path)).ToArray()
         WithMainForm(Sub(form)
                          CallPrivate(form, "AddSourcePaths", New Object() {paths})
                          Item(form, "bbiExtract").PerformClick()

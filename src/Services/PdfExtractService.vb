@@ -5,6 +5,9 @@ Imports DocAssetExtractor.Models
 Imports UglyToad.PdfPig
 Imports UglyToad.PdfPig.Content
 Imports UglyToad.PdfPig.Core
+Imports UglyToad.PdfPig.DocumentLayoutAnalysis
+Imports UglyToad.PdfPig.DocumentLayoutAnalysis.PageSegmenter
+Imports UglyToad.PdfPig.DocumentLayoutAnalysis.ReadingOrderDetector
 Imports UglyToad.PdfPig.Exceptions
 Imports UglyToad.PdfPig.Fonts
 Imports UglyToad.PdfPig.Tokens
@@ -24,6 +27,13 @@ Namespace Services
 
         ' 同じ行とみなすベースラインのずれ(文字サイズに対する割合)。
         Private Const SameLineToleranceFactor As Double = 0.5
+
+        ' ページを段・テキストボックスに分ける。左右・上下の空きが最も多い文字サイズ(1 文字分)を超えるところで分け、
+        ' 箇条書きの記号と本文の間や行間のような狭い空きでは分けない。
+        Private Shared ReadOnly PageSegmenter As New RecursiveXYCut(New RecursiveXYCut.RecursiveXYCutOptions() With {
+            .DominantFontWidthFunc = Function(letters) GetMostCommonSize(letters.Select(Function(l) l.PointSize)),
+            .DominantFontHeightFunc = Function(letters) GetMostCommonSize(letters.Select(Function(l) l.PointSize))
+        })
 
         Public Sub New(imageProcessor As ImageProcessorService)
             _imageProcessor = imageProcessor
@@ -63,12 +73,15 @@ Namespace Services
                             Dim pageLabel As String = "ページ" & pageNo.ToString()
 
                             Dim words As List(Of Word)
+                            Dim spaceLetters As List(Of Letter)
                             Dim images As List(Of IPdfImage)
                             ' 読み取れないページは警告を残してスキップし、ファイル全体は失敗にしない。
                             ' (ページ内容の解析失敗は PdfPig では InvalidOperationException になる)
                             Try
                                 Dim pdfPage As Page = document.GetPage(pageNo)
                                 words = pdfPage.GetWords().Where(Function(w) Not String.IsNullOrWhiteSpace(w.Text)).ToList()
+                                ' 単語に含まれない、ページに描かれた空白文字(半角・全角スペース)。
+                                spaceLetters = pdfPage.Letters.Where(Function(l) l.Value.Length > 0 AndAlso String.IsNullOrWhiteSpace(l.Value)).ToList()
                                 images = pdfPage.GetImages().ToList()
                             Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse
                                                         TypeOf ex Is PdfDocumentFormatException OrElse
@@ -80,11 +93,11 @@ Namespace Services
                             ' 本文サイズ推定のため、文書全体の文字サイズを集める。
                             letterSizes.AddRange(words.SelectMany(Function(w) w.Letters).Select(Function(l) l.PointSize))
 
-                            lines.AddRange(BuildPageLines(words, pageNo))
+                            lines.AddRange(BuildPageLines(words, spaceLetters, pageNo))
 
                             ' --- ページ内画像の取り込み ---
                             ExtractPageImages(images, pageNo, pageLabel, filePath, docResult, options, seenHashes,
-                                              skippedSmall, skippedDuplicate, skippedUnsupported)
+                                              skippedSmall, skippedDuplicate, skippedUnsupported, ct)
                         Next
 
                         ' 本文サイズ = 文書内で最も多い文字サイズ。各行の文字サイズ比を見出し推定に使う。
@@ -120,34 +133,36 @@ Namespace Services
         ' ----------------------------------------------------------------------
 
         ''' <summary>
-        ''' ページの単語をベースラインで行にまとめ、上から下の順に行ブロックと行の文字サイズを返す。
-        ''' ページ先頭行と、通常の行送りより明らかに広い間隔の後の行には段落区切りを付ける。
+        ''' ページの単語を PdfPig のレイアウト解析でテキストブロック(段・テキストボックス)に分け、
+        ''' ブロックを読み順に、ブロック内の行を上から下の順に並べて、行ブロックと行の文字サイズを返す。
+        ''' ブロックの先頭行と、通常の行送りより明らかに広い間隔の後の行には段落区切りを付ける。
         ''' </summary>
-        Private Shared Function BuildPageLines(words As List(Of Word), pageNo As Integer) As List(Of Tuple(Of ContentBlock, Double))
+        Private Shared Function BuildPageLines(words As List(Of Word), spaceLetters As List(Of Letter), pageNo As Integer) As List(Of Tuple(Of ContentBlock, Double))
             Dim result As New List(Of Tuple(Of ContentBlock, Double))
             If words.Count = 0 Then Return result
 
-            ' 上から下へ並べ、ベースラインが近い単語を同じ行にまとめる。
+            ' 読み順のブロックごとに、ベースラインが近い単語を同じ行にまとめて上から下へ並べる。
             Dim lineGroups As New List(Of List(Of Word))
-            For Each w As Word In words.OrderByDescending(Function(x) GetBaseline(x))
-                Dim current As List(Of Word) = If(lineGroups.Count > 0, lineGroups(lineGroups.Count - 1), Nothing)
-                If current IsNot Nothing AndAlso
-                   Math.Abs(GetBaseline(current(0)) - GetBaseline(w)) <= GetMostCommonSize(w.Letters.Select(Function(l) l.PointSize)) * SameLineToleranceFactor Then
-                    current.Add(w)
-                Else
-                    lineGroups.Add(New List(Of Word) From {w})
-                End If
+            Dim gaps As New List(Of Double?)   ' 同じブロック内の前の行とのベースライン間隔(ブロック先頭行は Nothing)
+            Dim layoutBlocks As IEnumerable(Of TextBlock) = UnsupervisedReadingOrderDetector.Instance.Get(PageSegmenter.GetBlocks(words))
+            For Each layoutBlock As TextBlock In layoutBlocks
+                Dim blockStart As Integer = lineGroups.Count
+                For Each w As Word In layoutBlock.TextLines.SelectMany(Function(l) l.Words).OrderByDescending(Function(x) GetBaseline(x))
+                    Dim current As List(Of Word) = If(lineGroups.Count > blockStart, lineGroups(lineGroups.Count - 1), Nothing)
+                    If current IsNot Nothing AndAlso
+                       Math.Abs(GetBaseline(current(0)) - GetBaseline(w)) <= GetMostCommonSize(w.Letters.Select(Function(l) l.PointSize)) * SameLineToleranceFactor Then
+                        current.Add(w)
+                    Else
+                        gaps.Add(If(current Is Nothing, CType(Nothing, Double?), GetBaseline(current(0)) - GetBaseline(w)))
+                        lineGroups.Add(New List(Of Word) From {w})
+                    End If
+                Next
             Next
 
-            ' 隣り合う行のベースライン間隔。
-            Dim gaps As New List(Of Double)
-            For i As Integer = 1 To lineGroups.Count - 1
-                gaps.Add(GetBaseline(lineGroups(i - 1)(0)) - GetBaseline(lineGroups(i)(0)))
-            Next
-            ' 通常の行送り = 隣り合う行のベースライン間隔で最も多いもの(0.5pt 単位、同数なら狭い方)。
+            ' 通常の行送り = ブロック内で隣り合う行のベースライン間隔で最も多いもの(0.5pt 単位、同数なら狭い方)。
             Dim usualGap As Double = 0
-            If gaps.Count > 0 Then
-                usualGap = gaps.GroupBy(Function(g) Math.Round(g * 2) / 2) _
+            If gaps.Any(Function(g) g.HasValue) Then
+                usualGap = gaps.Where(Function(g) g.HasValue).GroupBy(Function(g) Math.Round(g.Value * 2) / 2) _
                                .OrderByDescending(Function(grp) grp.Count()).ThenBy(Function(grp) grp.Key) _
                                .First().Key
             End If
@@ -157,28 +172,43 @@ Namespace Services
                 Dim lineWords As List(Of Word) = lineGroups(i).OrderBy(Function(w) w.BoundingBox.Left).ToList()
                 Dim block As New ContentBlock() With {
                     .Kind = ContentBlockKind.Paragraph,
-                    .Text = JoinLineWords(lineWords),
+                    .Text = JoinLineWords(lineWords, spaceLetters),
                     .IsFromPdf = True,
                     .PageOrSlideNumber = pageNo,
                     .IsPageFirstLine = (i = 0),
                     .IsPageLastLine = (i = lineGroups.Count - 1),
-                    .HasParagraphBreakBefore = (i = 0) OrElse gaps(i - 1) > usualGap * ParagraphGapFactor
+                    .HasParagraphBreakBefore = Not gaps(i).HasValue OrElse gaps(i).Value > usualGap * ParagraphGapFactor
                 }
                 result.Add(Tuple.Create(block, GetMostCommonSize(lineWords.SelectMany(Function(w) w.Letters).Select(Function(l) l.PointSize))))
             Next
             Return result
         End Function
 
-        ''' <summary>単語を半角スペースで結合する。日本語の文字どうしの境目にはスペースを入れない。</summary>
-        Private Shared Function JoinLineWords(lineWords As List(Of Word)) As String
+        ''' <summary>
+        ''' 単語を結合する。単語の間にページが描いた空白文字があればその文字(全角スペースは全角のまま)を、
+        ''' なければ半角スペースを入れる。描かれた空白のない日本語の文字どうしの境目にはスペースを入れない。
+        ''' </summary>
+        Private Shared Function JoinLineWords(lineWords As List(Of Word), spaceLetters As List(Of Letter)) As String
             Dim sb As New StringBuilder()
+            Dim previous As Word = Nothing
             For Each w As Word In lineWords
                 Dim t As String = w.Text.Trim()
                 If t.Length = 0 Then Continue For
-                If sb.Length > 0 AndAlso Not (IsJapaneseChar(sb(sb.Length - 1)) AndAlso IsJapaneseChar(t(0))) Then
-                    sb.Append(" "c)
+                If sb.Length > 0 Then
+                    ' 前の単語の最後の文字と、この単語の最初の文字の間に同じ行で描かれた空白文字。
+                    Dim prevLetter As Letter = previous.Letters(previous.Letters.Count - 1)
+                    Dim drawn As String = String.Concat(spaceLetters _
+                        .Where(Function(l) l.StartBaseLine.X > prevLetter.StartBaseLine.X AndAlso l.StartBaseLine.X < w.Letters(0).StartBaseLine.X AndAlso
+                                           Math.Abs(l.StartBaseLine.Y - GetBaseline(w)) <= w.Letters(0).PointSize * SameLineToleranceFactor) _
+                        .OrderBy(Function(l) l.StartBaseLine.X).Select(Function(l) l.Value))
+                    If drawn.Length > 0 Then
+                        sb.Append(drawn)
+                    ElseIf Not (IsJapaneseChar(sb(sb.Length - 1)) AndAlso IsJapaneseChar(t(0))) Then
+                        sb.Append(" "c)
+                    End If
                 End If
                 sb.Append(t)
+                previous = w
             Next
             Return sb.ToString()
         End Function
@@ -223,22 +253,27 @@ Namespace Services
                                       seenHashes As HashSet(Of String),
                                       ByRef skippedSmall As Integer,
                                       ByRef skippedDuplicate As Integer,
-                                      ByRef skippedUnsupported As Integer)
+                                      ByRef skippedUnsupported As Integer,
+                                      ct As CancellationToken)
 
             For index As Integer = 1 To images.Count
+                ct.ThrowIfCancellationRequested()
                 Dim pdfImage As IPdfImage = images(index - 1)
                 Dim baseName As String = $"page{pageNo}_image{index}"
 
                 Dim rawBytes As Byte() = Nothing
-                Dim extension As String
-                If IsDctEncoded(pdfImage) Then
-                    rawBytes = pdfImage.RawMemory.ToArray()
-                    extension = ".jpg"
-                Else
-                    Dim pngBytes As Byte() = Nothing
-                    If pdfImage.TryGetPng(pngBytes) Then rawBytes = pngBytes
-                    extension = ".png"
-                End If
+                Dim extension As String = If(IsDctEncoded(pdfImage), ".jpg", ".png")
+                ' 読み取れない(データが壊れた)画像はこの画像だけをスキップし、ページとファイルの残りは続ける。
+                Try
+                    If extension = ".jpg" Then
+                        rawBytes = pdfImage.RawMemory.ToArray()
+                    Else
+                        Dim pngBytes As Byte() = Nothing
+                        If pdfImage.TryGetPng(pngBytes) Then rawBytes = pngBytes
+                    End If
+                Catch ex As Exception
+                    ' 下で JPEG / PNG として取り出せない画像と同じく扱う。
+                End Try
                 Dim originalFileName As String = baseName & extension
 
                 If rawBytes Is Nothing OrElse rawBytes.Length = 0 Then
@@ -267,10 +302,11 @@ Namespace Services
             Next
         End Sub
 
-        ''' <summary>画像の唯一のフィルターが DCTDecode(JPEG)か判定する。</summary>
+        ''' <summary>画像の唯一のフィルターが DCTDecode(JPEG)か判定する。インライン画像ではキーが /F になる。</summary>
         Private Shared Function IsDctEncoded(pdfImage As IPdfImage) As Boolean
             Dim filterToken As IToken = Nothing
-            If pdfImage.ImageDictionary Is Nothing OrElse Not pdfImage.ImageDictionary.TryGet(NameToken.Filter, filterToken) Then Return False
+            If pdfImage.ImageDictionary Is Nothing OrElse Not (pdfImage.ImageDictionary.TryGet(NameToken.Filter, filterToken) OrElse
+                                                                pdfImage.ImageDictionary.TryGet(NameToken.F, filterToken)) Then Return False
             Dim filterArray As ArrayToken = TryCast(filterToken, ArrayToken)
             If filterArray IsNot Nothing AndAlso filterArray.Length = 1 Then filterToken = filterArray(0)
             Dim filterName As NameToken = TryCast(filterToken, NameToken)

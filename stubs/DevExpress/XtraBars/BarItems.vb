@@ -213,8 +213,12 @@ Namespace DevExpress.XtraBars
             tool.Text = If(link.Caption, Caption)
             tool.ToolTipText = If(SuperTip Is Nothing, Hint, SuperTip.Text)
             tool.Enabled = Enabled
-            tool.Available = link.Visible AndAlso Visibility <> BarItemVisibility.Never
-            If link.Separator IsNot Nothing Then link.Separator.Available = tool.Available
+            Dim available = link.Visible AndAlso Visibility <> BarItemVisibility.Never
+            Dim changed = tool.Available <> available
+            tool.Available = available
+            If link.Separator IsNot Nothing Then link.Separator.Available = available
+            ' Mono's strips do not lay themselves out again when an item comes or goes.
+            If changed Then tool.Owner?.PerformLayout()
 
             ' The appearance of the link's state applies where its options say so, else the Normal one.
             Dim state = If(Not Enabled, ItemAppearance.Disabled, If(link.Pressed, ItemAppearance.Pressed, If(link.Hovered, ItemAppearance.Hovered, ItemAppearance.Normal)))
@@ -301,6 +305,8 @@ Namespace DevExpress.XtraBars
             MyBase.UpdateLink(link)
             Dim progress = DirectCast(link.ToolStripItem, ToolStripProgressBar)
             progress.Value = Math.Max(progress.Minimum, Math.Min(progress.Maximum, CInt(If(EditValue, 0))))
+            ' Mono leaves a hidden tool strip item's bar on screen.
+            progress.ProgressBar.Visible = progress.Available
         End Sub
     End Class
 
