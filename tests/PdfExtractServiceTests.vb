@@ -19,7 +19,7 @@ Public Class PdfExtractServiceTests
     ' Debian's fonts-ipafont-gothic, embedded for lines with Japanese text.
     Private Const JapaneseFontPath As String = "/usr/share/fonts/opentype/ipafont-gothic/ipag.ttf"
 
-    ' Each page is a list of (text, font size, baseline y[, x]); the image, if any, goes on every page.
+    ' Each page is a list of (text, font size, baseline y), at x 50 or lineX(text); the image, if any, goes on every page.
     Private Function WritePdf(name As String, pages As (String, Double, Double)()(), Optional image As Byte() = Nothing, Optional asPng As Boolean = False,
                               Optional lineX As Func(Of String, Double) = Nothing) As String
         Dim builder As New PdfDocumentBuilder()
@@ -133,9 +133,9 @@ Public Class PdfExtractServiceTests
                 write(latin(vbLf & "endobj" & vbLf))
             Next
             Dim xref = fs.Position
-            write(latin($"xref" & vbLf & $"0 {objects.Length + 1}" & vbLf & "0000000000 65535 f " & vbLf &
+            write(latin("xref" & vbLf & $"0 {objects.Length + 1}" & vbLf & "0000000000 65535 f " & vbLf &
                         String.Concat(offsets.Select(Function(o) o.ToString("D10") & " 00000 n " & vbLf)) &
-                        $"trailer" & vbLf & $"<< /Size {objects.Length + 1} /Root 1 0 R >>" & vbLf & $"startxref" & vbLf & $"{xref}" & vbLf & "%%EOF"))
+                        "trailer" & vbLf & $"<< /Size {objects.Length + 1} /Root 1 0 R >>" & vbLf & "startxref" & vbLf & $"{xref}" & vbLf & "%%EOF"))
         End Using
         Return filePath
     End Function
