@@ -126,6 +126,13 @@ Namespace Services
                             note = AppendNote(note, "Web表示用にPNGへ変換")
                         ElseIf String.IsNullOrEmpty(ext) Then
                             ext = InferExtensionFromImageFormat(img.RawFormat)
+                            If String.IsNullOrEmpty(ext) Then
+                                ' Any other format, such as an icon, is redrawn so the bytes match
+                                ' the png label.
+                                rawBytesWork = RenderToRgbBytes(img, False, 92)
+                                ext = "png"
+                                note = AppendNote(note, "Web表示用にPNGへ変換")
+                            End If
                         End If
 
                         ' The hash is taken over the converted bytes, so duplicate detection
@@ -359,8 +366,8 @@ Namespace Services
         ''' マジックバイトから拡張子を推定する（壊れた ext 属性の救済等に利用）。
         ''' </summary>
         Public Shared Function DetectExtensionFromMagicBytes(data As Byte()) As String
-            ' Fewer than 4 bytes cannot match any signature. Only the WebP check reads up to index
-            ' 11, so it guards length 12 itself.
+            ' Fewer than 4 bytes cannot match any signature. The WebP and EMF checks read further,
+            ' so they guard their own lengths.
             If data Is Nothing OrElse data.Length < 4 Then Return String.Empty
 
             If data(0) = &HFF AndAlso data(1) = &HD8 AndAlso data(2) = &HFF Then Return "jpg"
@@ -375,6 +382,10 @@ Namespace Services
             If data.Length >= 12 AndAlso data(0) = &H52 AndAlso data(1) = &H49 AndAlso
                data(2) = &H46 AndAlso data(3) = &H46 AndAlso data(8) = &H57 AndAlso
                data(9) = &H45 AndAlso data(10) = &H42 AndAlso data(11) = &H50 Then Return "webp"
+            ' Placeable WMF key, and EMF header record with its " EMF" signature at offset 40.
+            If data(0) = &HD7 AndAlso data(1) = &HCD AndAlso data(2) = &HC6 AndAlso data(3) = &H9A Then Return "wmf"
+            If data.Length >= 44 AndAlso data(0) = &H1 AndAlso data(1) = &H0 AndAlso data(2) = &H0 AndAlso data(3) = &H0 AndAlso
+               data(40) = &H20 AndAlso data(41) = &H45 AndAlso data(42) = &H4D AndAlso data(43) = &H46 Then Return "emf"
 
             Return String.Empty
         End Function
@@ -389,12 +400,13 @@ Namespace Services
         End Function
 
         Private Shared Function InferExtensionFromImageFormat(fmt As System.Drawing.Imaging.ImageFormat) As String
-            ' Any format other than JPEG, PNG or GIF is labelled "png" without changing the bytes.
-            If fmt Is Nothing Then Return "png"
+            ' Any format other than JPEG, PNG or GIF gives an empty string, and the caller redraws it
+            ' as PNG.
+            If fmt Is Nothing Then Return String.Empty
             If fmt.Equals(System.Drawing.Imaging.ImageFormat.Jpeg) Then Return "jpg"
             If fmt.Equals(System.Drawing.Imaging.ImageFormat.Png) Then Return "png"
             If fmt.Equals(System.Drawing.Imaging.ImageFormat.Gif) Then Return "gif"
-            Return "png"
+            Return String.Empty
         End Function
 
         Private Shared Function IsCmykColorSpace(img As Image) As Boolean

@@ -457,8 +457,9 @@ Namespace Services
 
         Private Shared Function EscapeHtmlComment(text As String) As String
             If String.IsNullOrEmpty(text) Then Return String.Empty
-            ' Splits "--" pairs, which may not appear inside an HTML comment.
-            Return text.Replace("--", "- -")
+            ' Splits "--" pairs, which may not appear inside an HTML comment. The second pass splits
+            ' the pair that an odd run of hyphens leaves, so "---" gives "- - -".
+            Return text.Replace("--", "- -").Replace("--", "- -")
         End Function
 
 #End Region
