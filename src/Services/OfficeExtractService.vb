@@ -42,7 +42,7 @@ Namespace Services
 
         ' メディアファイル名を数字部分で自然順ソートするための正規表現
         ' 例: image2.png < image10.png を実現する。
-        Private Shared ReadOnly TrailingNumberRegex As New Regex("(\d+)", RegexOptions.Compiled)
+        Private Shared ReadOnly DigitRunRegex As New Regex("(\d+)", RegexOptions.Compiled)
 
         Public Sub New(imageProcessor As ImageProcessorService)
             _imageProcessor = imageProcessor
@@ -861,7 +861,7 @@ Namespace Services
             ' Every run of digits is padded, not only the trailing one. "image2.png" becomes
             ' "image00000002.png" and "image10.png" becomes "image00000010.png", so 2 sorts before
             ' 10. Runs of 8 or more digits are left unchanged.
-            Return TrailingNumberRegex.Replace(input, Function(m) m.Value.PadLeft(8, "0"c))
+            Return DigitRunRegex.Replace(input, Function(m) m.Value.PadLeft(8, "0"c))
         End Function
 
         ''' <summary>
