@@ -164,13 +164,13 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub splitMain_SplitterPositionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles splitMain.SplitterPositionChanged
-        ' メモ: 上部（抽出原稿一覧）の最大可動幅を 360 ピクセル（DPI 換算）に制限する
+        ' メモ: 左ペイン（抽出原稿一覧）の最大可動幅を 360 ピクセル（DPI 換算）に制限する
         Dim dpiScale As Double = If(DeviceDpi > 0, DeviceDpi / 96.0, 1.0)
-        Dim maxTopHeight As Integer = CInt(360 * dpiScale)
-        If splitMain.SplitterPosition > maxTopHeight Then
+        Dim maxLeftPaneWidth As Integer = CInt(MaxLeftPaneLogicalWidth * dpiScale)
+        If splitMain.SplitterPosition > maxLeftPaneWidth Then
             ' Setting the position raises this event again, but the value then equals the cap, so
             ' the check does not loop.
-            splitMain.SplitterPosition = maxTopHeight
+            splitMain.SplitterPosition = maxLeftPaneWidth
         End If
     End Sub
 
